@@ -1,0 +1,5 @@
+Module Program
+    Sub Main()
+        Application.Run(FolderBackupManagement)
+    End Sub
+End Module
