@@ -785,7 +785,7 @@ Public Class FolderBackupManagement
         ' copied on this save.
         SaveBackupConfig()
         UpdateFolderList()
-        lblStatus.Text = $"{selectedItems.Count} 个项目已删除"
+        lblStatus.Text = $"{indicesToRemove.Count} 个项目已删除"
     End Sub
 
     ' 初始化自动备份定时器
