@@ -1,0 +1,108 @@
+Imports System.IO
+
+Public Class ConfigTests
+    Inherits ProgramTest
+
+    Private Shared Function Selected(main As Object) As String
+        Return Run(Function() Ctl(Of ComboBox)(main, "cmbConfigFile").Text)
+    End Function
+
+    <Fact>
+    Public Sub Start_CreatesDefaultConfigAndSelectsIt()
+        Dim main = OpenMain()
+
+        Assert.True(File.Exists(Path.Combine(ConfigDir, "backup_config.fmbcfg.json")))
+        Assert.Equal(1, Run(Function() Ctl(Of ComboBox)(main, "cmbConfigFile").Items.Count))
+        Assert.Equal("backup_config", Selected(main))
+        Assert.Empty(Rows(main))
+        Assert.True(Run(Function() DirectCast(Member(main, "ReadonlyConsole"), Form).IsHandleCreated))
+    End Sub
+
+    <Fact>
+    Public Sub Start_LeavesOutAnUnreadableConfig()
+        Dim main = OpenMain(Sub()
+                                WriteConfig("broken", "{ not json")
+                                WriteConfig("fine", ConfigJson("fine", "", TmpPath("s"), TmpPath("t")))
+                            End Sub)
+
+        Dim names = Run(Function() Ctl(Of ComboBox)(main, "cmbConfigFile").Items.Cast(Of Object)().Select(Function(i) Member(i, "DisplayName")).ToList())
+        Assert.Equal({"backup_config", "fine"}, names.OrderBy(Function(n) n))
+    End Sub
+
+    <Fact>
+    Public Sub Start_SelectsTheConfigTiedToThisComputer()
+        Dim main = OpenMain(Sub()
+                                WriteConfig("other", ConfigJson("other", "not-" & Environment.MachineName, TmpPath("x"), TmpPath("y")))
+                                WriteConfig("mine", ConfigJson("mine", $"  {Environment.MachineName.ToUpper()} ", TmpPath("a"), TmpPath("b")))
+                            End Sub)
+
+        Assert.Equal("mine", Selected(main))
+        Assert.Equal({TmpPath("a")}, Rows(main))
+    End Sub
+
+    <Fact>
+    Public Sub SwitchingConfig_ListsItsItems()
+        Dim main = OpenMain(Sub() WriteConfig("second", ConfigJson("second", "", TmpPath("a"), TmpPath("b"), TmpPath("c"), TmpPath("d"))))
+        Assert.Empty(Rows(main))
+
+        Run(Sub()
+                Dim combo = Ctl(Of ComboBox)(main, "cmbConfigFile")
+                combo.SelectedIndex = combo.FindStringExact("second")
+            End Sub)
+
+        Assert.Equal({TmpPath("a"), TmpPath("c")}, Rows(main))
+    End Sub
+
+    Private Shared Function OpenEditor(main As Object) As Tuple(Of Task, Form)
+        Dim clicked = Click(main, "btnConfigNameEdit")
+        Return Tuple.Create(clicked, WaitForm(Function(f) TypeOf f Is ConfigEditDialog, "config editor"))
+    End Function
+
+    <Fact>
+    Public Sub EditConfig_ApplyRenamesAndTiesToComputer_RefusesBadNames_CancelKeepsFile()
+        Dim main = OpenMain()
+        Dim file = Path.Combine(ConfigDir, "backup_config.fmbcfg.json")
+
+        Dim editor = OpenEditor(main)
+        Run(Sub() Ctl(Of TextBox)(editor.Item2, "txtboxConfigName").Text = "Home")
+        Click(editor.Item2, "btnConfigBaseOnComputer_SelectThisComputer").Wait()
+        Click(editor.Item2, "btnApply")
+        Answer("成功", "OK")
+        editor.Item1.Wait()
+        Assert.Equal("Home", Selected(main))
+        Assert.Contains($"""AssociatedComputer"": ""{Environment.MachineName}""", IO.File.ReadAllText(file))
+
+        Dim before = IO.File.ReadAllText(file)
+        editor = OpenEditor(main)
+        For Each bad In {"  ", "a/b"}
+            Run(Sub() Ctl(Of TextBox)(editor.Item2, "txtboxConfigName").Text = bad)
+            Click(editor.Item2, "btnApply")
+            Answer("验证失败", "OK")
+        Next
+        Click(editor.Item2, "btnCancel")
+        editor.Item1.Wait()
+        Assert.Equal(before, IO.File.ReadAllText(file))
+        Assert.Equal("Home", Selected(main))
+    End Sub
+
+    Private Shared Sub NewConfig(main As Object, name As String)
+        Dim editor = OpenEditor(main)
+        Run(Sub() Ctl(Of TextBox)(editor.Item2, "txtboxConfigName").Text = name)
+        Click(editor.Item2, "btnNewConfig")
+        Answer("创建成功", "OK")
+        editor.Item1.Wait()
+    End Sub
+
+    <Fact>
+    Public Sub EditConfig_NewCreatesAFreshFileAndSelectsIt()
+        Dim main = OpenMain()
+
+        NewConfig(main, "Work")
+        Assert.True(File.Exists(Path.Combine(ConfigDir, "Work.fmbcfg.json")))
+        Assert.Equal("Work", Selected(main))
+
+        NewConfig(main, "Work")
+        Assert.True(File.Exists(Path.Combine(ConfigDir, "Work_1.fmbcfg.json")))
+        Assert.Equal(3, Run(Function() Ctl(Of ComboBox)(main, "cmbConfigFile").Items.Count))
+    End Sub
+End Class
