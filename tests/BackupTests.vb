@@ -131,7 +131,7 @@ Public Class BackupTests
     Public Sub AutoBackup_RunsAtTheSetMinuteOnlyWhenEnabled()
         Put(TmpPath("src", "a.txt"), "auto")
         Dim main = OpenWith(TmpPath("src"), TmpPath("dst"))
-        Dim check = Sub(enabled As Boolean, time As DateTime)
+        Dim tick = Sub(enabled As Boolean, time As DateTime)
                         Run(Sub()
                                 Ctl(Of CheckBox)(main, "chkAutoBackup").Checked = enabled
                                 Ctl(Of DateTimePicker)(main, "dtpBackupTime").Value = time
@@ -139,12 +139,12 @@ Public Class BackupTests
                             End Sub)
                     End Sub
 
-        check(False, DateTime.Now)
-        check(True, DateTime.Now.AddMinutes(-5))
+        tick(False, DateTime.Now)
+        tick(True, DateTime.Now.AddMinutes(-5))
         Assert.False(Directory.Exists(TmpPath("dst")))
 
         If DateTime.Now.Second >= 58 Then Threading.Thread.Sleep(3000) ' the check compares hour and minute
-        check(True, DateTime.Now)
+        tick(True, DateTime.Now)
         Until(Function() Ctl(Of Label)(main, "lblStatus").Text.StartsWith("自动备份完成"), "auto backup ends")
         Assert.Equal("auto", File.ReadAllText(TmpPath("dst", "a.txt")))
     End Sub
