@@ -48,7 +48,7 @@ Public Class BackupTests
 
         Assert.Equal("top", File.ReadAllText(TmpPath("dst", "a.txt")))
         Assert.Equal("nested", File.ReadAllText(TmpPath("dst", "sub", "deeper", "b.txt")))
-        Assert.Contains("LastBackupTime", File.ReadAllText(Path.Combine(ConfigDir, "backup_config.fmbcfg.json")))
+        Assert.Contains("LastBackupTime", File.ReadAllText(DefaultConfig))
         Assert.NotEqual("从未备份", Run(Function() Ctl(Of ListView)(main, "lvFolders").Items(0).SubItems(3).Text))
 
         Check(main)

@@ -11,7 +11,7 @@ Public Class ConfigTests
     Public Sub Start_CreatesDefaultConfigAndSelectsIt()
         Dim main = OpenMain()
 
-        Assert.True(File.Exists(Path.Combine(ConfigDir, "backup_config.fmbcfg.json")))
+        Assert.True(File.Exists(DefaultConfig))
         Assert.Equal(1, Run(Function() Ctl(Of ComboBox)(main, "cmbConfigFile").Items.Count))
         Assert.Equal("backup_config", Selected(main))
         Assert.Empty(Rows(main))
@@ -61,7 +61,6 @@ Public Class ConfigTests
     <Fact>
     Public Sub EditConfig_ApplyRenamesAndTiesToComputer_RefusesBadNames_CancelKeepsFile()
         Dim main = OpenMain()
-        Dim file = Path.Combine(ConfigDir, "backup_config.fmbcfg.json")
 
         Dim editor = OpenEditor(main)
         Run(Sub() Ctl(Of TextBox)(editor.Item2, "txtboxConfigName").Text = "Home")
@@ -70,9 +69,9 @@ Public Class ConfigTests
         Answer("成功", "OK")
         editor.Item1.Wait()
         Assert.Equal("Home", Selected(main))
-        Assert.Contains($"""AssociatedComputer"": ""{Environment.MachineName}""", IO.File.ReadAllText(file))
+        Assert.Contains($"""AssociatedComputer"": ""{Environment.MachineName}""", File.ReadAllText(DefaultConfig))
 
-        Dim before = IO.File.ReadAllText(file)
+        Dim before = File.ReadAllText(DefaultConfig)
         editor = OpenEditor(main)
         For Each bad In {"  ", "a/b"}
             Run(Sub() Ctl(Of TextBox)(editor.Item2, "txtboxConfigName").Text = bad)
@@ -81,7 +80,7 @@ Public Class ConfigTests
         Next
         Click(editor.Item2, "btnCancel")
         editor.Item1.Wait()
-        Assert.Equal(before, IO.File.ReadAllText(file))
+        Assert.Equal(before, File.ReadAllText(DefaultConfig))
         Assert.Equal("Home", Selected(main))
     End Sub
 

@@ -3,8 +3,6 @@ Imports System.IO
 Public Class ItemTests
     Inherits ProgramTest
 
-    Private ReadOnly DefaultConfig As String = Path.Combine(ConfigDir, "backup_config.fmbcfg.json")
-
     <Fact>
     Public Sub Add_TakesBothPathsThroughInputBoxes_RefusesSamePath()
         Environment.SetEnvironmentVariable("FBM_TEST_DIR", Tmp)

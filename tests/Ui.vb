@@ -14,6 +14,7 @@ Module Ui
     Private ReadOnly Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
 
     Public ReadOnly Property ConfigDir As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "config")
+    Public ReadOnly Property DefaultConfig As String = Path.Combine(ConfigDir, "backup_config.fmbcfg.json")
 
     Private Sub StartLoop()
         If pump IsNot Nothing Then Return
