@@ -86,6 +86,8 @@ Public Class ConfigEditDialog
 
         ' 1. 校验输入合法性
         Dim newConfigName = txtboxConfigName.Text.Trim() ' 新配置名称
+        ' 占位文本不作为名称
+        If txtboxConfigName.ForeColor = System.Drawing.Color.Gray Then newConfigName = ""
         ' 验证1：名称不能为空
         If String.IsNullOrEmpty(newConfigName) Then
             MessageBox.Show("配置显示名称不能为空！", "验证失败", MessageBoxButtons.OK, MessageBoxIcon.Warning)

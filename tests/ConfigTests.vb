@@ -73,8 +73,14 @@ Public Class ConfigTests
 
         Dim before = File.ReadAllText(DefaultConfig)
         editor = OpenEditor(main)
-        For Each bad In {"  ", "a/b"}
-            Run(Sub() Ctl(Of TextBox)(editor.Item2, "txtboxConfigName").Text = bad)
+        For Each bad In {"", "a/b"}
+            ' Typed into the box, which then loses the focus to Apply as on a click.
+            Run(Sub()
+                    Dim box = Ctl(Of TextBox)(editor.Item2, "txtboxConfigName")
+                    Assert.True(box.Focus())
+                    box.Text = bad
+                    Assert.True(Ctl(Of Button)(editor.Item2, "btnApply").Focus())
+                End Sub)
             Click(editor.Item2, "btnApply")
             Answer("验证失败", "OK")
         Next
