@@ -943,11 +943,8 @@ Public Class FolderBackupManagement
                         Dim newConfigName = Path.GetFileNameWithoutExtension(Path.GetFileNameWithoutExtension(newConfigPath))
                         For i As Integer = 0 To cmbConfigFile.Items.Count - 1
                             Dim item = DirectCast(cmbConfigFile.Items(i), ConfigItem)
-                            ' The new file is found by matching its name stem against DisplayName.
-                            ' It is selected only when its ConfigName equals that stem (ignoring
-                            ' case) or is empty; otherwise the selection made by LoadConfigFiles
-                            ' stays.
-                            If item.DisplayName.Equals(newConfigName, StringComparison.OrdinalIgnoreCase) Then
+                            ' The new file is found by its full path, as in the OK branch above.
+                            If item.FilePath.Equals(newConfigPath, StringComparison.OrdinalIgnoreCase) Then
                                 cmbConfigFile.SelectedIndex = i
                                 currentConfigPath = newConfigName ' 标记当前使用新配置
                                 Exit For

@@ -108,6 +108,8 @@ Public Class ConfigTests
 
         NewConfig(main, "Work")
         Assert.True(File.Exists(Path.Combine(ConfigDir, "Work_1.fmbcfg.json")))
+        Assert.Equal("Work", Selected(main))
+        Assert.Equal("Work_1.fmbcfg.json", Path.GetFileName(Run(Function() Member(Ctl(Of ComboBox)(main, "cmbConfigFile").SelectedItem, "FilePath"))))
         Assert.Equal(3, Run(Function() Ctl(Of ComboBox)(main, "cmbConfigFile").Items.Count))
     End Sub
 End Class
