@@ -1126,8 +1126,8 @@ Public Class FolderBackupManagement
                                        Me.ReadonlyConsole.Invoke(Sub()
                                                                      Me.ReadonlyConsole.WriteLine($"已处理 {filePath}", False)
                                                                      ' processedFiles is increased only after this, so
-                                                                     ' the count shown excludes the current file.
-                                                                     Me.ReadonlyConsole.WriteLine($"{processedFiles}/{totalFiles}个文件已完成, {compeleteditemcount}/{itemcount}个项目已完成", False)
+                                                                     ' the file just copied is added here.
+                                                                     Me.ReadonlyConsole.WriteLine($"{processedFiles + 1}/{totalFiles}个文件已完成, {compeleteditemcount}/{itemcount}个项目已完成", False)
                                                                  End Sub)
                                    Catch ex As Exception
                                        Me.ReadonlyConsole.Invoke(

@@ -43,9 +43,19 @@ Public Class BackupTests
         Put(TmpPath("src", "a.txt"), "top")
         Put(TmpPath("src", "sub", "deeper", "b.txt"), "nested")
         Dim main = OpenWith(TmpPath("src"), TmpPath("dst"))
+        Dim logPath = Path.Combine(Application.StartupPath, ".log.txt")
+        Dim logStart = New FileInfo(logPath).Length
 
         Assert.Equal(0, Backup(main))
 
+        Using log As New FileStream(logPath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
+            log.Seek(logStart, SeekOrigin.Begin)
+            Dim written = New StreamReader(log).ReadToEnd()
+            ' Each copied file's line counts that file.
+            Assert.Contains("1/2个文件已完成, 0/1个项目已完成", written)
+            Assert.Contains("2/2个文件已完成, 0/1个项目已完成", written)
+            Assert.DoesNotContain("0/2个文件已完成", written)
+        End Using
         Assert.Equal("top", File.ReadAllText(TmpPath("dst", "a.txt")))
         Assert.Equal("nested", File.ReadAllText(TmpPath("dst", "sub", "deeper", "b.txt")))
         Assert.Contains("LastBackupTime", File.ReadAllText(DefaultConfig))
