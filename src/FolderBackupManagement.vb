@@ -606,6 +606,9 @@ Public Class FolderBackupManagement
     Private Sub CopyFileWithResume(sourceFile As String, targetFile As String)
         Using sourceStream = New FileStream(sourceFile, FileMode.Open, FileAccess.Read)
             Using targetStream = New FileStream(targetFile, FileMode.OpenOrCreate, FileAccess.Write)
+                ' A target that is not shorter than the source is rewritten from the start; a
+                ' shorter one is resumed from its length.
+                If targetStream.Length >= sourceStream.Length Then targetStream.SetLength(0)
                 If targetStream.Length < sourceStream.Length Then
                     targetStream.Seek(targetStream.Length, SeekOrigin.Begin)
                     sourceStream.Seek(targetStream.Length, SeekOrigin.Begin)

@@ -68,18 +68,23 @@ Public Class BackupTests
     End Sub
 
     <Fact>
-    Public Sub Conflicts_OverwriteResumesShorterTargets_SkipKeepsThem()
+    Public Sub Conflicts_OverwriteResumesShorterTargetsAndRewritesOthers_SkipKeepsThem()
         Put(TmpPath("src", "f.txt"), "abcdef")
         Put(TmpPath("dst", "f.txt"), "abc")
+        Put(TmpPath("src", "x.txt"), "abc")
+        Put(TmpPath("dst", "x.txt"), "xyz")
+        Put(TmpPath("src", "y.txt"), "short")
+        Put(TmpPath("dst", "y.txt"), "much longer old")
         Dim main = OpenWith(TmpPath("src"), TmpPath("dst"))
+        Dim targets = Function() {"f.txt", "x.txt", "y.txt"}.Select(Function(n) File.ReadAllText(TmpPath("dst", n))).ToArray()
 
         SetMode(main, 1)
         Assert.Equal(0, Backup(main))
-        Assert.Equal("abc", File.ReadAllText(TmpPath("dst", "f.txt")))
+        Assert.Equal({"abc", "xyz", "much longer old"}, targets())
 
         SetMode(main, 0)
         Assert.Equal(0, Backup(main))
-        Assert.Equal("abcdef", File.ReadAllText(TmpPath("dst", "f.txt")))
+        Assert.Equal({"abcdef", "abc", "short"}, targets())
     End Sub
 
     <Fact>
