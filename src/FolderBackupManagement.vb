@@ -201,9 +201,10 @@ Public Class FolderBackupManagement
         ' 若默认配置文件不存在，再初始化并选中
         If Not File.Exists(DEFAULT_CONFIG_PATH) Then
             ' InitConfigFolder writes the default file, and the nested LoadConfigFiles calls this
-            ' method again, which then finds it in its first loop.
+            ' method again, which then finds it in its first loop. When the write failed, the list
+            ' is not scanned again, since that would land here once more.
             InitConfigFolder()
-            LoadConfigFiles()
+            If File.Exists(DEFAULT_CONFIG_PATH) Then LoadConfigFiles()
             ' 重新查找默认文件
             For Each item As ConfigItem In cmbConfigFile.Items
                 If item.FilePath.Equals(DEFAULT_CONFIG_PATH, StringComparison.OrdinalIgnoreCase) Then

@@ -30,6 +30,21 @@ Public Class ConfigTests
     End Sub
 
     <Fact>
+    Public Sub Start_ReportsAnUnwritableDefaultAndSelectsAnotherConfig()
+        ' A folder in the default file's place makes writing it fail, as a read-only config folder does.
+        Dim main As FolderBackupManagement = Nothing
+        Dim opening = Post(Sub() main = OpenMain(Sub()
+                                                     Directory.CreateDirectory(DefaultConfig)
+                                                     WriteConfig("fine", ConfigJson("fine", "", TmpPath("s"), TmpPath("t")))
+                                                 End Sub))
+        For Each caption In {"错误", "严重错误", "错误", "严重错误"}
+            Answer(caption, "OK")
+        Next
+        Until(Function() opening.IsCompleted, "main window opens")
+        Assert.Equal("fine", Selected(main))
+    End Sub
+
+    <Fact>
     Public Sub Start_SelectsTheConfigTiedToThisComputer()
         Dim main = OpenMain(Sub()
                                 WriteConfig("other", ConfigJson("other", "not-" & Environment.MachineName, TmpPath("x"), TmpPath("y")))
