@@ -606,10 +606,14 @@ Public Class FolderBackupManagement
     ' 断点续传文件复制
     Private Sub CopyFileWithResume(sourceFile As String, targetFile As String)
         Using sourceStream = New FileStream(sourceFile, FileMode.Open, FileAccess.Read)
-            Using targetStream = New FileStream(targetFile, FileMode.OpenOrCreate, FileAccess.Write)
-                ' A target that is not shorter than the source is rewritten from the start; a
-                ' shorter one is resumed from its length.
-                If targetStream.Length >= sourceStream.Length Then targetStream.SetLength(0)
+            Using targetStream = New FileStream(targetFile, FileMode.OpenOrCreate, FileAccess.ReadWrite)
+                ' Only a shorter target that holds the source's first bytes is resumed from its
+                ' length; any other target is rewritten from the start.
+                Dim sameStart = targetStream.Length < sourceStream.Length
+                Do While sameStart AndAlso targetStream.Position < targetStream.Length
+                    sameStart = targetStream.ReadByte() = sourceStream.ReadByte()
+                Loop
+                If Not sameStart Then targetStream.SetLength(0)
                 If targetStream.Length < sourceStream.Length Then
                     targetStream.Seek(targetStream.Length, SeekOrigin.Begin)
                     sourceStream.Seek(targetStream.Length, SeekOrigin.Begin)

@@ -68,23 +68,25 @@ Public Class BackupTests
     End Sub
 
     <Fact>
-    Public Sub Conflicts_OverwriteResumesShorterTargetsAndRewritesOthers_SkipKeepsThem()
+    Public Sub Conflicts_OverwriteResumesAStartedCopyAndRewritesOthers_SkipKeepsThem()
         Put(TmpPath("src", "f.txt"), "abcdef")
         Put(TmpPath("dst", "f.txt"), "abc")
         Put(TmpPath("src", "x.txt"), "abc")
         Put(TmpPath("dst", "x.txt"), "xyz")
         Put(TmpPath("src", "y.txt"), "short")
         Put(TmpPath("dst", "y.txt"), "much longer old")
+        Put(TmpPath("src", "z.txt"), "new text")
+        Put(TmpPath("dst", "z.txt"), "old")
         Dim main = OpenWith(TmpPath("src"), TmpPath("dst"))
-        Dim targets = Function() {"f.txt", "x.txt", "y.txt"}.Select(Function(n) File.ReadAllText(TmpPath("dst", n))).ToArray()
+        Dim targets = Function() {"f.txt", "x.txt", "y.txt", "z.txt"}.Select(Function(n) File.ReadAllText(TmpPath("dst", n))).ToArray()
 
         SetMode(main, 1)
         Assert.Equal(0, Backup(main))
-        Assert.Equal({"abc", "xyz", "much longer old"}, targets())
+        Assert.Equal({"abc", "xyz", "much longer old", "old"}, targets())
 
         SetMode(main, 0)
         Assert.Equal(0, Backup(main))
-        Assert.Equal({"abcdef", "abc", "short"}, targets())
+        Assert.Equal({"abcdef", "abc", "short", "new text"}, targets())
     End Sub
 
     <Fact>
