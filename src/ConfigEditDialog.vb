@@ -64,9 +64,10 @@ Public Class ConfigEditDialog
             ' 精简错误日志
             MessageBox.Show($"加载配置元数据失败：{ex.Message}", "错误", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Debug.WriteLine($"ConfigEditDialog 加载失败：{ex.StackTrace}")
-            ' Cancel tells the caller that loading failed and nothing can be edited.
+            ' Cancel tells the caller that loading failed and nothing can be edited. The form has
+            ' no window yet, so it closes as soon as the caller's ShowDialog loads it.
             DialogResult = DialogResult.Cancel
-            Me.Close()
+            AddHandler Me.Load, Sub() Me.Close()
         End Try
     End Sub
 

@@ -74,7 +74,7 @@ Public Class ConfigTests
     End Function
 
     <Fact>
-    Public Sub EditConfig_ApplyRenamesAndTiesToComputer_RefusesBadNames_CancelKeepsFile()
+    Public Sub EditConfig_ApplyRenamesAndTiesToComputer_RefusesBadNames_CancelKeepsFile_ReportsABrokenFile()
         Dim main = OpenMain()
 
         Dim editor = OpenEditor(main)
@@ -103,6 +103,13 @@ Public Class ConfigTests
         editor.Item1.Wait()
         Assert.Equal(before, File.ReadAllText(DefaultConfig))
         Assert.Equal("Home", Selected(main))
+
+        ' A config broken on disk after the start shows the error and opens no editor.
+        File.WriteAllText(DefaultConfig, "{ not json")
+        Dim clicked = Click(main, "btnConfigNameEdit")
+        Answer("错误", "OK")
+        Assert.True(clicked.Wait(30000))
+        Assert.Null(Run(Function() FindForm(Function(f) TypeOf f Is ConfigEditDialog)))
     End Sub
 
     Private Shared Sub NewConfig(main As Object, name As String)
