@@ -1040,10 +1040,15 @@ Public Class FolderBackupManagement
                 Dim target = currentConfig.BackupItems(index).TargetPath
                 ' Items are processed one after another. Each Await returns to the UI thread, so
                 ' the form stays responsive while files copy.
-                Await BackupFolderAsync(source, target, selectedItems.Count, compeleteditemcount)
-                ' Copy errors for single files are caught inside BackupFolderAsync, so the time is
-                ' set even when some files failed.
-                currentConfig.BackupItems(index).LastBackupTime = DateTime.Now
+                Try
+                    Await BackupFolderAsync(source, target, selectedItems.Count, compeleteditemcount)
+                    ' Copy errors for single files are caught inside BackupFolderAsync, so the time
+                    ' is set even when some files failed.
+                    currentConfig.BackupItems(index).LastBackupTime = DateTime.Now
+                Catch ex As Exception
+                    ' A missing source fails only this item, which keeps its old time.
+                    ShowError($"项目{source}备份失败", ex)
+                End Try
             End If
             Me.ReadonlyConsole.Invoke(Sub() Me.ReadonlyConsole.WriteLine($"{currentFileCount_global}/{totalFiles_global}个文件已完成, {compeleteditemcount_global}/{itemcount_global}个项目已完成", False))
             Me.ReadonlyConsole.Invoke(Sub()

@@ -39,7 +39,7 @@ Public Class BackupTests
     End Function
 
     <Fact>
-    Public Sub Backup_CopiesEveryFileOfCheckedItemsAndStampsTheTime()
+    Public Sub Backup_CopiesEveryFileOfCheckedItemsAndStampsTheTime_ReportsAMissingSource()
         Put(TmpPath("src", "a.txt"), "top")
         Put(TmpPath("src", "sub", "deeper", "b.txt"), "nested")
         Dim main = OpenWith(TmpPath("src"), TmpPath("dst"))
@@ -65,6 +65,14 @@ Public Class BackupTests
         Dim clicked = Click(main, "btnBackup")
         Answer("操作提示", "OK")
         clicked.Wait()
+
+        Directory.Delete(TmpPath("src"), True)
+        Check(main, 0)
+        Run(Sub() Ctl(Of Label)(main, "lblStatus").Text = "")
+        Click(main, "btnBackup")
+        Answer("错误", "OK")
+        Until(Function() Ctl(Of Label)(main, "lblStatus").Text = "备份完成", "backup ends")
+        Assert.False(Run(Function() Ctl(Of ProgressBar)(main, "progressBar").Visible))
     End Sub
 
     <Fact>
