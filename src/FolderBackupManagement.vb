@@ -649,9 +649,11 @@ Public Class FolderBackupManagement
     ''' </summary>
     Private Function NeedOverwrite(sourceFile As String, targetFile As String) As Boolean
         ' 根据外部冲突处理选项决定批量行为
-        If cmbConflictAction.SelectedIndex = 0 Then
+        ' This runs on the worker thread, so the combo box is read through Invoke.
+        Dim conflictMode As Integer = Me.Invoke(Function() cmbConflictAction.SelectedIndex)
+        If conflictMode = 0 Then
             batchConflictChoice = ConflictDialog.ConflictResult.YesToAll
-        ElseIf cmbConflictAction.SelectedIndex = 1 Then
+        ElseIf conflictMode = 1 Then
             batchConflictChoice = ConflictDialog.ConflictResult.NoToAll
         End If
 
