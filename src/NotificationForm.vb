@@ -5,7 +5,7 @@ Class NotificationForm
                    Optional ByVal content As String = "",
                    Optional usingrtf As Boolean = False
                      )
-        Me.Name = title
+        Me.Name = name
         ' InitializeComponent never sets Text, so the title assigned first is kept.
         Me.Text = title
         ' 此调用是设计器所必需的。
