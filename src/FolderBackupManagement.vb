@@ -858,10 +858,16 @@ Public Class FolderBackupManagement
                 If item Is Nothing Then Continue For
 
                 Me.ReadonlyConsole.Invoke(Sub() Me.ReadonlyConsole.WriteLine($"自动备份：开始处理 {item.SourcePath} → {item.TargetPath}", False))
-                ' 等待备份完成
-                Await BackupFolderAsync(item.SourcePath, item.TargetPath, selectedBackupItems.Count, itemIndex)
-                ' 更新单个备份项的最后备份时间
-                item.LastBackupTime = DateTime.Now
+                Try
+                    ' 等待备份完成
+                    Await BackupFolderAsync(item.SourcePath, item.TargetPath, selectedBackupItems.Count, itemIndex)
+                    ' 更新单个备份项的最后备份时间
+                    item.LastBackupTime = DateTime.Now
+                Catch ex As Exception
+                    ' As with the backup button, a missing source fails only this item, which keeps
+                    ' its old time.
+                    ShowError($"项目{item.SourcePath}自动备份失败", ex)
+                End Try
                 ' The selected list holds the same BackupItem objects as the config, so
                 ' LastBackupTime set above is what gets saved.
                 itemIndex += 1

@@ -153,9 +153,9 @@ Public Class BackupTests
     End Sub
 
     <Fact>
-    Public Sub AutoBackup_RunsAtTheSetMinuteOnlyWhenEnabled()
+    Public Sub AutoBackup_RunsAtTheSetMinuteOnlyWhenEnabled_ReportsAMissingSource()
         Put(TmpPath("src", "a.txt"), "auto")
-        Dim main = OpenWith(TmpPath("src"), TmpPath("dst"))
+        Dim main = OpenWith(TmpPath("gone"), TmpPath("dst0"), TmpPath("src"), TmpPath("dst"))
         Dim tick = Sub(enabled As Boolean, time As DateTime)
                         Run(Sub()
                                 Ctl(Of CheckBox)(main, "chkAutoBackup").Checked = enabled
@@ -170,7 +170,10 @@ Public Class BackupTests
 
         If DateTime.Now.Second >= 58 Then Threading.Thread.Sleep(3000) ' the check compares hour and minute
         tick(True, DateTime.Now)
+        ' The missing first source is reported; the next item is still copied and stamped.
+        Answer("错误", "OK")
         Until(Function() Ctl(Of Label)(main, "lblStatus").Text.StartsWith("自动备份完成"), "auto backup ends")
         Assert.Equal("auto", File.ReadAllText(TmpPath("dst", "a.txt")))
+        Assert.Equal(1, System.Text.RegularExpressions.Regex.Matches(File.ReadAllText(DefaultConfig), "LastBackupTime").Count)
     End Sub
 End Class
