@@ -84,6 +84,11 @@ Public Class ConfigEditDialog
             MessageBox.Show("配置数据未初始化！", "验证失败", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
+        ' In new-config mode there is no file to overwrite, so Apply creates one as New does.
+        If String.IsNullOrEmpty(currentConfigPath) Then
+            btnNewConfig_Click(sender, e)
+            Return
+        End If
 
         ' 1. 校验输入合法性
         Dim newConfigName = txtboxConfigName.Text.Trim() ' 新配置名称
