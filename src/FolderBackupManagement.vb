@@ -1091,17 +1091,16 @@ Public Class FolderBackupManagement
                            ' Conflict answers such as "yes to all" are reset for every folder
                            ' pair, so they never carry over to the next item.
                            batchConflictChoice = ConflictDialog.ConflictResult.No
-                           Dim currentFileCount As Integer = 0
+                           Dim conflictMode As Integer = 0
 
                            Me.Invoke(Sub()
                                          If cmbConflictAction IsNot Nothing AndAlso
                                    cmbConflictAction.SelectedIndex >= 0 Then
-                                             ' currentFileCount holds the conflict mode index
-                                             ' here, not a count: 0 overwrite, 1 skip, 2 prompt.
+                                             ' 0 overwrite, 1 skip, 2 prompt.
                                              ' The combo box belongs to the UI thread, so it is
                                              ' read through Invoke. With no selection it stays 0
                                              ' and acts as overwrite.
-                                             currentFileCount = cmbConflictAction.SelectedIndex
+                                             conflictMode = cmbConflictAction.SelectedIndex
                                          End If
                                      End Sub)
 
@@ -1130,7 +1129,7 @@ Public Class FolderBackupManagement
                                Else
                                    ' A file missing from the target is always copied; only
                                    ' existing ones depend on the mode.
-                                   Select Case currentFileCount
+                                   Select Case conflictMode
                                        Case 0 ' 覆盖所有
                                            needCopy = NeedOverwrite(filePath, targetPath)
                                        Case 1 ' 跳过所有
@@ -1171,7 +1170,7 @@ Public Class FolderBackupManagement
                                        processedFiles -= 1
                                    End Try
                                Else
-                                   Me.ReadonlyConsole.Invoke(Sub() Me.ReadonlyConsole.WriteLine($"[跳过] 目标文件已存在：{targetPath}（冲突模式：{If(currentFileCount = 0, "覆盖", "跳过")}）", False))
+                                   Me.ReadonlyConsole.Invoke(Sub() Me.ReadonlyConsole.WriteLine($"[跳过] 目标文件已存在：{targetPath}（冲突模式：{If(conflictMode = 0, "覆盖", "跳过")}）", False))
                                End If
 
                                processedFiles += 1
