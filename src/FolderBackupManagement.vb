@@ -1030,7 +1030,7 @@ Public Class FolderBackupManagement
         progressBar.Visible = True
         lblStatus.Text = "开始备份..."
         Me.ReadonlyConsole.Invoke(Sub() Me.ReadonlyConsole.WriteLine($"启动总的备份操作", False))
-        Dim compeleteditemcount As Integer = 0
+        Dim completeditemcount As Integer = 0
         ' 顺序处理所选项目
         For Each item As ListViewItem In selectedItems
             ' The row index is used as the BackupItems index. This holds only while the rows
@@ -1049,7 +1049,7 @@ Public Class FolderBackupManagement
                 ' Items are processed one after another. Each Await returns to the UI thread, so
                 ' the form stays responsive while files copy.
                 Try
-                    Await BackupFolderAsync(source, target, selectedItems.Count, compeleteditemcount)
+                    Await BackupFolderAsync(source, target, selectedItems.Count, completeditemcount)
                     ' Copy errors for single files are caught inside BackupFolderAsync, so the time
                     ' is set even when some files failed.
                     currentConfig.BackupItems(index).LastBackupTime = DateTime.Now
@@ -1058,14 +1058,14 @@ Public Class FolderBackupManagement
                     ShowError($"项目{source}备份失败", ex)
                 End Try
             End If
-            Me.ReadonlyConsole.Invoke(Sub() Me.ReadonlyConsole.WriteLine($"{currentFileCount_global}/{totalFiles_global}个文件已完成, {compeleteditemcount_global}/{itemcount_global}个项目已完成", False))
+            Me.ReadonlyConsole.Invoke(Sub() Me.ReadonlyConsole.WriteLine($"{currentFileCount_global}/{totalFiles_global}个文件已完成, {completeditemcount_global}/{itemcount_global}个项目已完成", False))
             Me.ReadonlyConsole.Invoke(Sub()
                                           Me.ReadonlyConsole.WriteLine("=" & New String("="c, 50), False)
                                           Me.ReadonlyConsole.WriteLine($"【备份任务完成】", False)
                                           Me.ReadonlyConsole.WriteLine($"结束时间：{DateTime.Now:yyyy-MM-dd HH:mm:ss}", False)
                                           Me.ReadonlyConsole.WriteLine("=" & New String("="c, 50), False)
                                       End Sub)
-            compeleteditemcount += 1
+            completeditemcount += 1
         Next
 
         SaveBackupConfig()
@@ -1079,13 +1079,13 @@ Public Class FolderBackupManagement
     Private totalFiles_global As Integer = 0
     Private currentFileCount_global As Integer = 0
     Private itemcount_global As Integer = 0
-    Private compeleteditemcount_global As Integer = 0
+    Private completeditemcount_global As Integer = 0
     ''' <summary>
     ''' The whole copy runs on a thread-pool thread, so every control access goes through Me.Invoke.
-    ''' compeleteditemcount is passed by value: increasing it inside changes only the local copy and
-    ''' compeleteditemcount_global, never the caller's counter.
+    ''' completeditemcount is passed by value: increasing it inside changes only the local copy and
+    ''' completeditemcount_global, never the caller's counter.
     ''' </summary>
-    Private Async Function BackupFolderAsync(source As String, target As String, itemcount As Integer, compeleteditemcount As Integer) As Task
+    Private Async Function BackupFolderAsync(source As String, target As String, itemcount As Integer, completeditemcount As Integer) As Task
         Await Task.Run(Sub()
                            itemcount_global = itemcount
                            ' Conflict answers such as "yes to all" are reset for every folder
@@ -1142,12 +1142,12 @@ Public Class FolderBackupManagement
                                If needCopy Then
                                    Try
                                        CopyFileWithResume(filePath, targetPath)
-                                       Me.Invoke(Sub() lblStatus.Text = $"已处理  ({compeleteditemcount}/{itemcount}个项目已完成): {filePath}")
+                                       Me.Invoke(Sub() lblStatus.Text = $"已处理  ({completeditemcount}/{itemcount}个项目已完成): {filePath}")
                                        Me.ReadonlyConsole.Invoke(Sub()
                                                                      Me.ReadonlyConsole.WriteLine($"已处理 {filePath}", False)
                                                                      ' processedFiles is increased only after this, so
                                                                      ' the file just copied is added here.
-                                                                     Me.ReadonlyConsole.WriteLine($"{processedFiles + 1}/{totalFiles}个文件已完成, {compeleteditemcount}/{itemcount}个项目已完成", False)
+                                                                     Me.ReadonlyConsole.WriteLine($"{processedFiles + 1}/{totalFiles}个文件已完成, {completeditemcount}/{itemcount}个项目已完成", False)
                                                                  End Sub)
                                    Catch ex As Exception
                                        Me.ReadonlyConsole.Invoke(
@@ -1182,14 +1182,14 @@ Public Class FolderBackupManagement
                                currentFileCount_global = processedFiles
                            Next
 
-                           compeleteditemcount += 1
+                           completeditemcount += 1
                            processedFiles += 1
-                           compeleteditemcount_global = compeleteditemcount
+                           completeditemcount_global = completeditemcount
                            Me.Invoke(Sub()
                                          ' The bar is reset after each folder pair, so it shows
                                          ' progress per item, not for the whole run.
                                          progressBar.Value = 0
-                                         lblStatus.Text = $"备份完成：共处理 {totalFiles} 个文件（{compeleteditemcount}/{itemcount} 项目）"
+                                         lblStatus.Text = $"备份完成：共处理 {totalFiles} 个文件（{completeditemcount}/{itemcount} 项目）"
                                      End Sub)
                        End Sub)
     End Function
