@@ -162,16 +162,16 @@ Public Class ConfigEditDialog
             End If
 
             ' 2. 生成唯一配置文件路径（避免覆盖现有文件）
-            Dim configDir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "config") ' 配置目录
+            Dim configDir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, CONFIG_FOLDER) ' 配置目录
             ' 格式化文件名称（配置名称+拓展名）
-            Dim fileName = $"{newConfigName}.fmbcfg.json"
+            Dim fileName = $"{newConfigName}{CONFIG_FILE_EXT}"
             Dim targetPath = Path.Combine(configDir, fileName)
             ' 自动追加索引（如已存在则生成"_1.fmbcfg.json"）
             Dim index = 1
             ' Suffixes count up from 1 until a free name is found, e.g. "Home.fmbcfg.json" and
             ' "Home_1.fmbcfg.json" exist, so the file is "Home_2.fmbcfg.json".
             While File.Exists(targetPath)
-                fileName = $"{newConfigName}_{index}.fmbcfg.json"
+                fileName = $"{newConfigName}_{index}{CONFIG_FILE_EXT}"
                 targetPath = Path.Combine(configDir, fileName)
                 index += 1
             End While
