@@ -61,7 +61,6 @@ Public Class ConfigEditDialog
             ' 同步按钮文本（使用系统计算机名称）
             btnConfigBaseOnComputer_SelectThisComputer.Text = $"自动填充当前计算机名称（{Environment.MachineName}）"
         Catch ex As Exception
-            ' 精简错误日志
             MessageBox.Show($"加载配置元数据失败：{ex.Message}", "错误", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Debug.WriteLine($"ConfigEditDialog 加载失败：{ex.StackTrace}")
             ' Cancel tells the caller that loading failed and nothing can be edited. The form has
@@ -143,7 +142,7 @@ Public Class ConfigEditDialog
 
     Private Sub btnNewConfig_Click(sender As Object, e As EventArgs) Handles btnNewConfig.Click
         Try
-            ' 1. 校验输入合法性（复用原有逻辑，确保名称有效）
+            ' 1. 校验输入合法性
             Dim newConfigName = txtboxConfigName.Text.Trim() ' 新配置名称
             ' 占位文本不作为名称
             If txtboxConfigName.ForeColor = System.Drawing.Color.Gray Then newConfigName = ""

@@ -69,7 +69,6 @@ Public Class FolderBackupManagement
                 Dim json = JsonSerializer.Serialize(defaultConfig, options)
                 File.WriteAllText(DEFAULT_CONFIG_PATH, json)
 
-                ' 更新UI而不是直接发布控制台
                 Me.ReadonlyConsole.Invoke(
                     Sub()
                         Me.ReadonlyConsole.WriteLine($"默认配置文件已创建：{DEFAULT_CONFIG_PATH}", False)
@@ -191,7 +190,7 @@ Public Class FolderBackupManagement
                 ' Setting SelectedItem raises SelectedIndexChanged, which already loads this
                 ' config. The explicit LoadBackupConfig calls later load it again.
                 cmbConfigFile.SelectedItem = item
-                ' 关键：把选中的默认配置名称赋给currentConfigPath
+                ' 把选中的默认配置名称赋给currentConfigPath
                 currentConfigPath = Path.GetFileNameWithoutExtension(Path.GetFileNameWithoutExtension(item.FilePath))
                 Me.ReadonlyConsole.Invoke(Sub() Me.ReadonlyConsole.WriteLine($"默认配置已选中：{item.FilePath}", False))
                 Return
@@ -209,7 +208,6 @@ Public Class FolderBackupManagement
             For Each item As ConfigItem In cmbConfigFile.Items
                 If item.FilePath.Equals(DEFAULT_CONFIG_PATH, StringComparison.OrdinalIgnoreCase) Then
                     cmbConfigFile.SelectedItem = item
-                    ' 同样补全赋值
                     currentConfigPath = Path.GetFileNameWithoutExtension(Path.GetFileNameWithoutExtension(item.FilePath))
                     Return
                 End If
