@@ -904,7 +904,7 @@ Public Class FolderBackupManagement
     End Sub
 
     Private Sub UserManualAndEULAbtn_Click(sender As Object, e As EventArgs) Handles UserManualAndEULAbtn.Click
-        Using notificationDlg As New NotificationForm("NotificationForm", "NotificationForm", Misc.RtfContent1, True)
+        Using notificationDlg As New NotificationForm("NotificationForm", "NotificationForm", Misc.UserManualAndEulaRtf, True)
             notificationDlg.Visible = False
             notificationDlg.ShowDialog()
         End Using

@@ -1,7 +1,7 @@
 ' RTF shown by the user manual and EULA window (NotificationForm); the Chinese text is written
 ' as RTF \uN? escapes.
 Module Misc
-    Public ReadOnly RtfContent1 As String =
+    Public ReadOnly UserManualAndEulaRtf As String =
         "{\rtf1\ansi\deff0{\fonttbl{\f0\fnil\fcharset134 SimSun;}}\uc1\f0\fs20 " &
         "\b\fs24 \u29992?\u25143?\u25163?\u20876?\b0\fs20\par " &
         "\u26412?\u31243?\u24207?\u25226?\u28304?\u25991?\u20214?\u22841?\u22791?\u20221?\u21040?\u30446?" &
