@@ -596,9 +596,7 @@ Public Class FolderBackupManagement
         Dim relativeUri = uriSource.MakeRelativeUri(uriTarget)
         ' Uri escapes characters such as spaces (a b.txt becomes a%20b.txt), so the text is
         ' unescaped before use as a file path.
-        Dim relativePath = Uri.UnescapeDataString(relativeUri.ToString().Replace("/", Path.DirectorySeparatorChar))
-
-        Return relativePath
+        Return Uri.UnescapeDataString(relativeUri.ToString().Replace("/", Path.DirectorySeparatorChar))
     End Function
 
     ' 断点续传文件复制
